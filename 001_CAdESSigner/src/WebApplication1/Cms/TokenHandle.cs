@@ -1,0 +1,72 @@
+using CAdESSigner;
+using Net.Pkcs11Interop.Common;
+using Net.Pkcs11Interop.HighLevelAPI;
+using System;
+using System.Collections.Generic;
+
+namespace WebApplication1.Cms
+{
+    public class TokenHandle
+    {
+        public static CAdESSigner.JsonSigner LoadToken(string libraryPath, string pin)
+        {
+            if (String.IsNullOrEmpty(libraryPath))
+                throw new ArgumentNullException("libraryPath");
+
+            if (pin == null)
+                throw new ArgumentNullException("pin");
+        
+            Pkcs11 pkcs11 = null;
+            try
+            {
+                pkcs11 = new Pkcs11(libraryPath, AppType.MultiThreaded);
+                List<Slot> slots = pkcs11.GetSlotList(SlotsType.WithTokenPresent);
+                foreach (Slot slotItem in slots)
+                {
+                    SlotInfo slotInfo = slotItem.GetSlotInfo();
+                    if (slotInfo.SlotFlags.TokenPresent)
+                    {
+                        Session session = null;
+                        try
+                        {
+                           
+                            session = slotItem.OpenSession(SessionType.ReadOnly);
+                            if (String.IsNullOrEmpty(pin))
+                            {
+                                if (session != null)
+                                {
+                                    session.Dispose();
+                                    session = null;
+                                }
+                                continue;
+                            }
+                            session.Login(CKU.CKU_USER, pin);
+                            JsonSigner signer = new JsonSigner(slotItem, session);
+                            return signer;
+                        }
+                        catch (Exception ex)
+                        {
+                            Console.WriteLine(ex);
+                            if (session != null)
+                            {
+                                session.Dispose();
+                                session = null;
+                            }
+                        }
+                    }
+                }
+            }
+            catch (Exception ex)
+            {
+                Console.WriteLine(ex);
+                if (pkcs11 != null)
+                {
+                    pkcs11.Dispose();
+                    pkcs11 = null;
+                }
+              
+            }
+            return null;
+        }
+    }
+}
