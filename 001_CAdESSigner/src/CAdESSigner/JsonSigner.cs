@@ -32,14 +32,14 @@ namespace CAdESSigner
         /// </summary>
         private bool _disposed = false;
         // Slot that keeps USB token
-        private Slot _slot = null;
+        private ISlot _slot = null;
         // Session instance that slot is keeping inside
-        private Session _session = null;
+        private ISession _session = null;
 
         /// <summary>
         /// Creates a new instance of JsonSigner
         /// </summary>
-        public JsonSigner(Slot slot,Session session)
+        public JsonSigner(ISlot slot,ISession session)
         {
             _slot = slot;
             _session = session;
@@ -52,38 +52,38 @@ namespace CAdESSigner
                 throw new ObjectDisposedException(this.GetType().FullName);
 
             // Prepare attribute template that defines search criteria
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                List<ObjectAttribute> objAttrs = new List<ObjectAttribute>();
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
+                List<IObjectAttribute> objAttrs = new List<IObjectAttribute>();
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
 
                 // Find all objects matching search criteria
-                List<ObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
+                List<IObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
 
-                ObjectAttribute certValueAttr = session.GetAttributeValue(objectHandles[0], new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
+                IObjectAttribute certValueAttr = session.GetAttributeValue(objectHandles[0], new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
                 byte[] certData = certValueAttr.GetValueAsByteArray();
                 X509Certificate2 cert = new X509Certificate2(certData);
                 return cert.RawData;
             }
         }
-        public ObjectHandle GetPrivateKey(string certThumbprint) {
+        public IObjectHandle GetPrivateKey(string certThumbprint) {
 
             if (_disposed)
                 throw new ObjectDisposedException(this.GetType().FullName);
 
             // Prepare attribute template that defines search criteria
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                List<ObjectAttribute> objAttrs = new List<ObjectAttribute>();
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
+                List<IObjectAttribute> objAttrs = new List<IObjectAttribute>();
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
 
                 // Find all objects matching search criteria
-                List<ObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
+                List<IObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
                 foreach (var item in objectHandles)
                 {
-                    ObjectAttribute certValueAttr = session.GetAttributeValue(item, new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
+                    IObjectAttribute certValueAttr = session.GetAttributeValue(item, new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
                     byte[] certData = certValueAttr.GetValueAsByteArray();
                     X509Certificate2 cert = new X509Certificate2(certData);
 
@@ -93,7 +93,7 @@ namespace CAdESSigner
                         List<CKA> attributes = new List<CKA>();
                         attributes.Add(CKA.CKA_VALUE);
                         attributes.Add(CKA.CKA_ID);
-                        List<ObjectAttribute> foundAttributes = _session.GetAttributeValue(item, attributes);
+                        List<IObjectAttribute> foundAttributes = _session.GetAttributeValue(item, attributes);
 
                         byte[] ckaValue = foundAttributes[0].GetValueAsByteArray();
                         byte[] ckaId = foundAttributes[1].GetValueAsByteArray();
@@ -110,17 +110,17 @@ namespace CAdESSigner
                 throw new ObjectDisposedException(this.GetType().FullName);
 
             // Prepare attribute template that defines search criteria
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                List<ObjectAttribute> objAttrs = new List<ObjectAttribute>();
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
+                List<IObjectAttribute> objAttrs = new List<IObjectAttribute>();
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
 
                 // Find all objects matching search criteria
-                List<ObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
+                List<IObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
                 foreach (var item in objectHandles)
                 {
-                    ObjectAttribute certValueAttr = session.GetAttributeValue(item, new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
+                    IObjectAttribute certValueAttr = session.GetAttributeValue(item, new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
                     byte[] certData = certValueAttr.GetValueAsByteArray();
                     X509Certificate2 cert = new X509Certificate2(certData);
 
@@ -130,7 +130,7 @@ namespace CAdESSigner
                         List<CKA> attributes = new List<CKA>();
                         attributes.Add(CKA.CKA_VALUE);
                         attributes.Add(CKA.CKA_ID);
-                        List<ObjectAttribute> foundAttributes = _session.GetAttributeValue(objectHandles[0], attributes);
+                        List<IObjectAttribute> foundAttributes = _session.GetAttributeValue(objectHandles[0], attributes);
                         return true;
                     }
                 }
@@ -168,11 +168,11 @@ namespace CAdESSigner
 
             byte[] signBytes = null;
             // get file key from cert thumbprint
-            ObjectHandle objectPrivateKey = GetPrivateKey(certificate.Thumbprint);
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly)) {
+            IObjectHandle objectPrivateKey = GetPrivateKey(certificate.Thumbprint);
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly)) {
 
                 // Initialize CKM_RSA_PKCS mechanism since data were already hashed
-                using (Mechanism mechanism = new Mechanism(CKM.CKM_RSA_PKCS))
+                using (IMechanism mechanism = session.Factories.MechanismFactory.Create(CKM.CKM_RSA_PKCS))
                 {
                     // Sign data
                     signBytes = session.Sign(mechanism, objectPrivateKey, digestInfo);
@@ -233,7 +233,7 @@ namespace CAdESSigner
         /// </summary>
         /// <param name="ckaId">Private key CKA_ID</param>
         /// <returns>Handle of private key or null if private key was not found</returns>
-        private ObjectHandle FindPrivateKey(byte[] ckaId)
+        private IObjectHandle FindPrivateKey(byte[] ckaId)
         {
             if (_disposed)
                 throw new ObjectDisposedException(this.GetType().FullName);
@@ -242,16 +242,16 @@ namespace CAdESSigner
                 throw new System.ArgumentException("Private key label and/or id has to be specified");
 
             // Open RO Session
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
                 // Prepare attribute template that defines search criteria
-                List<ObjectAttribute> objAttrs = new List<ObjectAttribute>();
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_PRIVATE_KEY));
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_KEY_TYPE, CKK.CKK_RSA));
-                objAttrs.Add(new ObjectAttribute(CKA.CKA_ID, ckaId));
+                List<IObjectAttribute> objAttrs = new List<IObjectAttribute>();
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_PRIVATE_KEY));
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_KEY_TYPE, CKK.CKK_RSA));
+                objAttrs.Add(session.Factories.ObjectAttributeFactory.Create(CKA.CKA_ID, ckaId));
 
                 // Find all objects matching search criteria
-                List<ObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
+                List<IObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
 
                 // Check if object was found
                 if (objectHandles.Count < 1)
@@ -312,7 +312,7 @@ namespace CAdESSigner
         {
             // Fill digestAlgorithm field with appropriate value
             DerObjectIdentifier oid = new DerObjectIdentifier(hashOid);
-            AlgorithmIdentifier digestAlgorithm = new AlgorithmIdentifier(oid, null);
+            AlgorithmIdentifier digestAlgorithm = new AlgorithmIdentifier(oid, DerNull.Instance);
 
             // Create DigestInfo
             DigestInfo digestInfo = new DigestInfo(digestAlgorithm, hash);

@@ -16,17 +16,17 @@ namespace WebApplication1.Cms
             if (pin == null)
                 throw new ArgumentNullException("pin");
         
-            Pkcs11 pkcs11 = null;
+            IPkcs11Library pkcs11 = null;
             try
             {
-                pkcs11 = new Pkcs11(libraryPath, AppType.MultiThreaded);
-                List<Slot> slots = pkcs11.GetSlotList(SlotsType.WithTokenPresent);
-                foreach (Slot slotItem in slots)
+                pkcs11 = new Pkcs11InteropFactories().Pkcs11LibraryFactory.LoadPkcs11Library(new Pkcs11InteropFactories(), libraryPath, AppType.MultiThreaded);
+                List<ISlot> slots = pkcs11.GetSlotList(SlotsType.WithTokenPresent);
+                foreach (ISlot slotItem in slots)
                 {
-                    SlotInfo slotInfo = slotItem.GetSlotInfo();
+                    ISlotInfo slotInfo = slotItem.GetSlotInfo();
                     if (slotInfo.SlotFlags.TokenPresent)
                     {
-                        Session session = null;
+                        ISession session = null;
                         try
                         {
                            
