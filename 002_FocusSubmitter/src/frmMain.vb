@@ -546,7 +546,7 @@ Public Class frmMain
                                 Dim origFile As String = tmpPath & "\" & dtFileNames(1, mCounter)
                                 Dim OnlyFileName As String = Path.GetFileNameWithoutExtension(origFile)
                                 Dim OnlyExtOfFile As String = Path.GetExtension(origFile)
-                                Dim signedFile As String = tmpPath & OnlyFileName & "signed" & OnlyExtOfFile
+                                Dim signedFile As String = tmpPath & OnlyFileName & "Signed" & OnlyExtOfFile
                                 If File.Exists(signedFile) Then
                                     If isLogCreated Then
                                         WriteLog("signed File exists at " & signedFile, "")
