@@ -27,6 +27,7 @@ namespace CAdESSigner.Tests
                 UseShellExecute = false,
                 RedirectStandardOutput = true
             };
+            info.EnvironmentVariables.Remove("MONO_PATH"); // set for the submitter's tests only
             using (Process p = Process.Start(info))
             {
                 string output = p.StandardOutput.ReadToEnd();
