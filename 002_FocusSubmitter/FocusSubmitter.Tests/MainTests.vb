@@ -5,7 +5,7 @@ Public Class MainTests
     <Fact>
     Public Sub LogInListMarkAndSaveKeyPassword()
         SetUpDatabase()
-        changedata("Update flat_files SET isSubmitted='N', SubmittedBy=NULL where Job_No in (21,22)")
+        changedata("Update flat_files SET isSubmitted='N', SubmittedBy=NULL where Job_No in (21,22,31)")
         changedata("Delete from Config where br_Code=2")
         Dim loginMessages As List(Of String) = Nothing
         Dim main = StartMain(loginMessages, {"", ""}, {"admin", "wrong"}, {"admin", "admin123"})
