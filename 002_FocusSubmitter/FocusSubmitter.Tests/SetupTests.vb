@@ -29,6 +29,21 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub SetupDialogFetchesDatabaseDetailsFromVendorService()
+        Dim dir = NewWorkFolder()
+        Dim form As New frmPassCode()
+        form.txtURL.Text = "127.0.0.2"
+        Assert.Empty(Messages(Sub() Raise(form, "txtURL_Validating", New CancelEventArgs())))
+        Assert.Equal("", form.txtDBName.Text & form.txtDBPass.Text)
+
+        form.txtURL.Text = "127.0.0.1"
+        Assert.Empty(Messages(Sub() Raise(form, "txtURL_Validating", New CancelEventArgs())))
+        Assert.Equal({"FocusDB", "vendor-pass", "1433"}, {form.txtDBName.Text, form.txtDBPass.Text, form.txtDBPort.Text})
+        Raise(form, "btnSave_Click", EventArgs.Empty)
+        Assert.Equal("vendor-pass", Decrypt(ReadIni("SETTINGS", "dbPass", ""), encText))
+    End Sub
+
+    <Fact>
     Public Sub IniKeepsSectionsAndReplacesValues()
         Dim dir = NewWorkFolder()
         Assert.Equal("fallback", ReadIni("SETTINGS", "URL", "fallback"))
