@@ -3,7 +3,6 @@
 Namespace ADODB
 
     Public Enum CursorLocationEnum
-        adUseServer = 2
         adUseClient = 3
     End Enum
 
@@ -41,14 +40,12 @@ Namespace ADODB
     Public Class Field
         Private ReadOnly owner As Recordset
         Friend ReadOnly Index As Integer
-        Public ReadOnly Property Name As String
-        Public ReadOnly Property Type As DataTypeEnum
+        Friend ReadOnly Name As String
 
-        Friend Sub New(owner As Recordset, index As Integer, name As String, type As DataTypeEnum)
+        Friend Sub New(owner As Recordset, index As Integer, name As String)
             Me.owner = owner
-            Me.index = index
+            Me.Index = index
             Me.Name = name
-            Me.Type = type
         End Sub
 
         ' The value in the current row.
@@ -71,10 +68,10 @@ Namespace ADODB
         End Sub
 
         Public Sub Append(name As String, type As DataTypeEnum, definedSize As Integer, attrib As FieldAttributeEnum, fieldValue As Object)
-            list.Add(New Field(owner, list.Count, name, type))
+            list.Add(New Field(owner, list.Count, name))
         End Sub
 
-        Public ReadOnly Property Count As Integer
+        Friend ReadOnly Property Count As Integer
             Get
                 Return list.Count
             End Get
