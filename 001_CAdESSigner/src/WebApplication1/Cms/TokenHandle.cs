@@ -19,7 +19,8 @@ namespace WebApplication1.Cms
             IPkcs11Library pkcs11 = null;
             try
             {
-                pkcs11 = new Pkcs11InteropFactories().Pkcs11LibraryFactory.LoadPkcs11Library(new Pkcs11InteropFactories(), libraryPath, AppType.MultiThreaded);
+                Pkcs11InteropFactories factories = new Pkcs11InteropFactories();
+                pkcs11 = factories.Pkcs11LibraryFactory.LoadPkcs11Library(factories, libraryPath, AppType.MultiThreaded);
                 List<ISlot> slots = pkcs11.GetSlotList(SlotsType.WithTokenPresent);
                 foreach (ISlot slotItem in slots)
                 {
