@@ -70,6 +70,7 @@ Public Class MainTests
             Assert.Equal(If(typed = "", {"Key Password cannot be blank!"}, New String() {}), shown)
         Next
         Assert.Equal("654321", KeyPass)
+        Assert.True(main.Enabled)
         Assert.Equal("1", ReturnFieldName("Select count(*) from Config where br_Code=2 and ConfigName='Digital_Key_Password'"))
         main.txtBrName.SelectedIndex = 0
         Assert.Equal("123456", KeyPass)

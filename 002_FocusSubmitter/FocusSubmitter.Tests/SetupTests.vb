@@ -13,13 +13,20 @@ Public Class SetupTests
         Assert.Equal({"DB Name cannot be blank!"}, Messages(Sub() Raise(form, "txtDBName_Validating", cancel)))
         Assert.True(cancel.Cancel)
 
-        form.txtURL.Text = "127.0.0.1"
-        form.txtDBName.Text = "FocusDB"
-        form.txtDBPass.Text = "s3cret"
-        form.txtDBPort.Text = "1433"
-        Raise(form, "btnSave_Click", EventArgs.Empty)
-
-        Assert.Equal("&OK", form.btnSave.Text)
+        ' Without Focus.ini the main window starts the setup dialog: Save, then OK gives the window back.
+        Dim main As New frmMain()
+        Messages(Sub() main.Show(), Sub(f)
+                                        Dim setup = DirectCast(f, frmPassCode)
+                                        setup.txtURL.Text = "127.0.0.1"
+                                        setup.txtDBName.Text = "FocusDB"
+                                        setup.txtDBPass.Text = "s3cret"
+                                        setup.txtDBPort.Text = "1433"
+                                        Raise(setup, "btnSave_Click", EventArgs.Empty)
+                                        Assert.Equal("&OK", setup.btnSave.Text)
+                                        Raise(setup, "btnSave_Click", EventArgs.Empty)
+                                    End Sub)
+        Assert.True(main.Enabled)
+        main.Dispose()
         Assert.Contains("[SETTINGS]", File.ReadAllText(Path.Combine(dir, "Focus.ini")))
         Assert.Equal("127.0.0.1", ReadIni("SETTINGS", "URL", ""))
         Assert.NotEqual("FocusDB", ReadIni("SETTINGS", "dbName", ""))

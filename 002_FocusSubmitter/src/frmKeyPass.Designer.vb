@@ -41,9 +41,9 @@ Partial Class frmKeyPass
         '
         'Label1
         '
-        Me.Label1.Location = New System.Drawing.Point(15, 22)
+        Me.Label1.Location = New System.Drawing.Point(9, 22)
         Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(91, 17)
+        Me.Label1.Size = New System.Drawing.Size(97, 17)
         Me.Label1.TabIndex = 1
         Me.Label1.Text = "Key Password :"
         Me.Label1.TextAlign = System.Drawing.ContentAlignment.MiddleRight
@@ -60,7 +60,7 @@ Partial Class frmKeyPass
         '
         Me.btnSave.Location = New System.Drawing.Point(236, 80)
         Me.btnSave.Name = "btnSave"
-        Me.btnSave.Size = New System.Drawing.Size(107, 23)
+        Me.btnSave.Size = New System.Drawing.Size(107, 27)
         Me.btnSave.TabIndex = 1
         Me.btnSave.Text = "&Save"
         Me.btnSave.UseVisualStyleBackColor = True

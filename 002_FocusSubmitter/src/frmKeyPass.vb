@@ -24,6 +24,6 @@ Public Class frmKeyPass
             cmd.ExecuteNonQuery()
         End If
         KeyPass = txtKeyPass.Text
-        Me.Dispose()
+        Me.Close()
     End Sub
 End Class

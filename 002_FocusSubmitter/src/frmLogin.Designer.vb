@@ -80,7 +80,7 @@ Partial Class frmLogin
         '
         Me.btnLogin.Location = New System.Drawing.Point(236, 110)
         Me.btnLogin.Name = "btnLogin"
-        Me.btnLogin.Size = New System.Drawing.Size(107, 23)
+        Me.btnLogin.Size = New System.Drawing.Size(107, 27)
         Me.btnLogin.TabIndex = 1
         Me.btnLogin.Text = "&Login"
         Me.btnLogin.UseVisualStyleBackColor = True

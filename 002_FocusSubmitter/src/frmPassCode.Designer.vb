@@ -122,7 +122,7 @@ Partial Class frmPassCode
         '
         Me.btnSave.Location = New System.Drawing.Point(332, 175)
         Me.btnSave.Name = "btnSave"
-        Me.btnSave.Size = New System.Drawing.Size(107, 23)
+        Me.btnSave.Size = New System.Drawing.Size(107, 27)
         Me.btnSave.TabIndex = 1
         Me.btnSave.Text = "&Save"
         Me.btnSave.UseVisualStyleBackColor = True

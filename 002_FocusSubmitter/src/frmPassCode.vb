@@ -10,7 +10,7 @@ Public Class frmPassCode
 
     Private Sub frmPassCode_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then
-            Me.Dispose()
+            Me.Close()
         Else
             btnSave.Text = "&Save"
         End If
@@ -25,7 +25,7 @@ Public Class frmPassCode
 
             btnSave.Text = "&OK"
         Else
-            Me.Dispose()
+            Me.Close()
         End If
     End Sub
 
