@@ -31,12 +31,18 @@ Public Class SignTests
 
     <Fact>
     Public Sub SignsMailsAndMarksSelectedJobs()
-        Dim dir = SetUpSigning("Y")
-        changedata("Update flat_files SET isSubmitted='N', SubmittedBy=NULL where Job_No in (21,22)")
+        Dim dir = SetUpSigning("N")
+        changedata("Update flat_files SET isSubmitted='N', SubmittedBy=NULL where Job_No in (21,22,31)")
         Dim before = MailsTo("INBOM4@icegate.gov.in").Length + MailsTo("INNSA1@icegate.gov.in").Length
         Dim main = StartMain(Nothing, {"admin", "admin123"})
         Assert.Equal({"22", "21"}, Column(main.jobGrid, 1))
 
+        ' Not in production: nothing is mailed and the jobs stay pending.
+        Assert.Empty(SignSelected(main))
+        Assert.Equal(before, MailsTo("INBOM4@icegate.gov.in").Length + MailsTo("INNSA1@icegate.gov.in").Length)
+        Assert.Equal({"22", "21"}, Column(main.jobGrid, 1))
+
+        writeIni("SETTINGS", "Production", "Y")
         Assert.Empty(SignSelected(main))
 
         Dim mails = MailsTo("INBOM4@icegate.gov.in").Concat(MailsTo("INNSA1@icegate.gov.in")).ToArray()
@@ -53,7 +59,21 @@ Public Class SignTests
         Assert.Equal("Y|999999", ReturnFieldName("Select isSubmitted || '|' || SubmittedBy from flat_files where Job_No=21"))
         Assert.Empty(Directory.GetDirectories(dir).Where(Function(d) Path.GetFileName(d) <> "digisign"))
         Assert.Equal(0, main.jobGrid.Rows.Count)
+
+        ' Chennai has no mail settings: its job is not mailed with Mumbai's, but kept in the default folder.
+        main.txtBrName.SelectedIndex = 1
+        Assert.Equal({"31"}, Column(main.jobGrid, 1))
+        Assert.Equal({"Email Not Configured! You may have to manually upload the flat file!!!"}, SignSelected(main))
+        Assert.Empty(MailsTo("INMAA1@icegate.gov.in"))
+        Assert.Equal("\Focus\FlatFiles\", ReadIni("SETTINGS", "Default Folder", ""))
+        Assert.Equal("Y|999999", ReturnFieldName("Select isSubmitted || '|' || SubmittedBy from flat_files where Job_No=31"))
         main.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub LogInFolderThatCannotBeWrittenFails()
+        Environment.CurrentDirectory = "/proc"
+        Assert.False(WriteLog("Starting Signing process"))
     End Sub
 
     <Fact>

@@ -265,6 +265,7 @@ Public Class frmMain
             headerCheckBox.Location = New Point(headerLocation.X + 8, headerLocation.Y + 2)
             headerCheckBox.BackColor = Color.White
             headerCheckBox.Size = New Size(18, 18)
+            RemoveHandler headerCheckBox.Click, AddressOf HeaderCheckBox_Clicked
             AddHandler headerCheckBox.Click, AddressOf HeaderCheckBox_Clicked
             jobGrid.Controls.Add(headerCheckBox)
             ' Add a CheckBox Column to the DataGridView at the first position
@@ -273,6 +274,7 @@ Public Class frmMain
             checkBoxColumn.Width = 30
             checkBoxColumn.Name = "checkBoxColumn"
             jobGrid.Columns.Insert(0, checkBoxColumn)
+            RemoveHandler jobGrid.CellContentClick, AddressOf jobGrid_CellClick
             AddHandler jobGrid.CellContentClick, AddressOf jobGrid_CellClick
         End If
 
@@ -396,6 +398,7 @@ Public Class frmMain
                 Else
                     MsgBox("Email Not Configured! You may have to manually upload the flat file!!!", vbInformation, DrName)
                     cmbManualsubmit.Text = "YES"
+                    host = ""
 
                 End If
 
@@ -432,7 +435,7 @@ Public Class frmMain
                 If cmbManualsubmit.Text = "YES" Then
                     Dim sFolder As String = ReadIni("SETTINGS", "Folder Name", "")
                     If sFolder = "" Then
-                        Dim strDrive As String = Path.GetPathRoot(Environment.CurrentDirectory)
+                        Dim strDrive As String = Path.GetPathRoot(Environment.CurrentDirectory).TrimEnd("\"c, "/"c)
                         If Not System.IO.Directory.Exists(strDrive & "\Focus\FlatFiles") Then
                             System.IO.Directory.CreateDirectory(strDrive & "\Focus\FlatFiles")
                             tmpPath = strDrive & "\Focus\FlatFiles" & "\"
@@ -517,8 +520,9 @@ Public Class frmMain
                             p.Start()
                             Dim output As String = p.StandardOutput.ReadToEnd()
                             p.WaitForExit()
+                            p.Dispose()
                             WriteLog(output, "")
-                            If output.Substring(0, 2) = "00" Then
+                            If Strings.Left(output, 2) = "00" Then
                                 If isLogCreated Then
                                     WriteLog("File created!", "")
                                 End If
@@ -537,7 +541,7 @@ Public Class frmMain
 
                     lblProgress.Text = "Signing Files. This may take some time depends upon number of files ..."
 
-                    If dtFileNames.GetLength(1) > 0 Then
+                    If dtFileNames IsNot Nothing AndAlso dtFileNames.GetLength(1) > 0 Then
                         lblProgress.Text = "Uploading Files...."
 
                         For mCounter = 0 To dtFileNames.GetLength(1) - 1
@@ -647,7 +651,7 @@ Public Class frmMain
                 Return True
             Else
                 WriteLog("Job No." & jobNo & " is not submitted through email. File Placed at default folder", "")
-                Return True
+                Return cmbManualsubmit.Text = "YES"
             End If
         Catch ex As Exception
             Dim st As StackTrace = New StackTrace(ex, True)

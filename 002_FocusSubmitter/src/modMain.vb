@@ -113,7 +113,7 @@ l0:
                 strFileName = fName
             End If
 
-            If Not File.Exists(Environment.CurrentDirectory & "\" & strFileName) Then writeFile("", strFileName)
+            If Not File.Exists(Environment.CurrentDirectory & "\" & strFileName) Then File.WriteAllText(Environment.CurrentDirectory & "\" & strFileName, "")
 
             Using w As StreamWriter = File.AppendText(Environment.CurrentDirectory & "\" & strFileName)
                 w.WriteLine([Now] & " :" & strLog)

@@ -107,7 +107,7 @@ Module modSql
         ' Fields must be appended before Open, and in column order, because rows are later copied
         ' by index.
         For Each dc In inColumns
-            resultFields.Append(dc.ColumnName, TranslateType(dc.DataType), dc.MaxLength,
+            resultFields.Append(dc.ColumnName, TranslateType(dc.DataType), If(dc.MaxLength < 0, Integer.MaxValue, dc.MaxLength),
                                 If(dc.AllowDBNull, ADODB.FieldAttributeEnum.adFldIsNullable,
                                     ADODB.FieldAttributeEnum.adFldUnspecified), Nothing)
         Next
