@@ -67,6 +67,47 @@ namespace CAdESSigner.Tests
             // Without an output folder the signed file lands beside the input.
             Assert.StartsWith("00: Sign successfully", Run("\"" + input + "\"", Pin, Pk));
             Assert.Equal(signed, File.ReadAllText(Path.Combine(dir, "noteSigned.txt")));
+
+            // A missing output folder is reported as an error only.
+            Assert.StartsWith("80:", Run("\"" + input + "\"", Pin, Pk, "\"" + Path.Combine(outDir, "none") + "\""));
+        }
+
+        // A token (made by stubs/make-token.sh) that lists a CA certificate, with no key of its own,
+        // before the signer's certificate.
+        [Fact]
+        public void SignsWithTheCertificateThatHasAKey()
+        {
+            string dir = TempDir();
+            string conf = Path.Combine(dir, "softhsm2.conf");
+            File.WriteAllText(conf, "directories.tokendir = " + Path.Combine(dir, "tokens") + "\n");
+            File.WriteAllText(Path.Combine(dir, "note.txt"), "line");
+            const string caFirst = @"set -e; mkdir tokens; bash ""$0"" >/dev/null
+                openssl req -x509 -newkey rsa:2048 -nodes -subj /CN=CA -keyout ca.key -out ca.pem 2>/dev/null
+                openssl x509 -in ca.pem -outform DER -out ca.der
+                t=""pkcs11-tool --module /usr/lib/softhsm/libsofthsm2.so --login --pin ${TOKEN_PIN:-123456}""
+                $t --read-object --type cert --id 01 -o signer.der >/dev/null 2>&1
+                $t --write-object ca.der --type cert --id 02 --label ca >/dev/null 2>&1
+                for i in $(seq 20); do
+                    $t --list-objects --type cert 2>/dev/null | grep -m1 label: | grep -q ca && exit 0
+                    $t --delete-object --type cert --id 01 >/dev/null 2>&1
+                    $t --write-object signer.der --type cert --id 01 --label signer >/dev/null 2>&1
+                done; exit 1";
+            string makeToken = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../../stubs/make-token.sh");
+            Environment.SetEnvironmentVariable("SOFTHSM2_CONF", conf);
+            try
+            {
+                var info = new ProcessStartInfo("bash", "-c '" + caFirst + "' \"" + makeToken + "\"") { WorkingDirectory = dir, UseShellExecute = false };
+                using (Process make = Process.Start(info))
+                {
+                    make.WaitForExit();
+                    Assert.Equal(0, make.ExitCode);
+                }
+                Assert.StartsWith("00: Sign successfully", Run(Path.Combine(dir, "note.txt"), Pin, Pk));
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("SOFTHSM2_CONF", null);
+            }
         }
 
         [Fact]

@@ -61,7 +61,14 @@ namespace CAdESSigner
                 // Find all objects matching search criteria
                 List<IObjectHandle> objectHandles = _session.FindAllObjects(objAttrs);
 
-                IObjectAttribute certValueAttr = session.GetAttributeValue(objectHandles[0], new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
+                // The signing certificate is the first one whose CKA_ID a private key on the token shares
+                IObjectHandle certHandle = objectHandles.Find(handle => _session.FindAllObjects(new List<IObjectAttribute>() {
+                    session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_PRIVATE_KEY),
+                    session.Factories.ObjectAttributeFactory.Create(CKA.CKA_ID, session.GetAttributeValue(handle, new List<CKA>() { CKA.CKA_ID })[0].GetValueAsByteArray()) }).Count > 0);
+                if (certHandle == null)
+                    throw new ObjectNotFoundException("No certificate with a private key was found");
+
+                IObjectAttribute certValueAttr = session.GetAttributeValue(certHandle, new List<CKA>() { CKA.CKA_VALUE, CKA.CKA_ID })[0];
                 byte[] certData = certValueAttr.GetValueAsByteArray();
                 X509Certificate2 cert = new X509Certificate2(certData);
                 return cert.RawData;
@@ -130,7 +137,7 @@ namespace CAdESSigner
                         List<CKA> attributes = new List<CKA>();
                         attributes.Add(CKA.CKA_VALUE);
                         attributes.Add(CKA.CKA_ID);
-                        List<IObjectAttribute> foundAttributes = _session.GetAttributeValue(objectHandles[0], attributes);
+                        List<IObjectAttribute> foundAttributes = _session.GetAttributeValue(item, attributes);
                         return true;
                     }
                 }

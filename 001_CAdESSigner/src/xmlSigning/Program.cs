@@ -97,9 +97,9 @@ namespace xmlSigning
                     else
                         pathToSignOut = SignedFilePath;
 
-                    Console.WriteLine("00: Sign successfully");
                     string extension = Path.GetExtension(fileInputPath);
                     System.IO.File.WriteAllText(Path.Combine( pathToSignOut,Path.GetFileNameWithoutExtension(fileInputPath) + "Signed"+ extension), Signed);
+                    Console.WriteLine("00: Sign successfully");
                 }
                 else
                 {

@@ -56,6 +56,8 @@ namespace WebApplication1.Cms
                         }
                     }
                 }
+                // No slot gave a logged-in session, so nothing holds on to the library
+                pkcs11.Dispose();
             }
             catch (Exception ex)
             {
