@@ -164,12 +164,11 @@ namespace CAdESSigner
 
             IDigest hashAlgorithm = GetHashGenerator(HashAlgorithm.SHA1);
             // hash bang sha256 tren du lieu
-            byte[] hash2 = ComputeDigest(GetHashGenerator(HashAlgorithm.SHA256),Encoding.UTF8.GetBytes(data));
+            byte[] sha256Hash = ComputeDigest(GetHashGenerator(HashAlgorithm.SHA256),Encoding.UTF8.GetBytes(data));
 
             // hash sha1 tren gia tri hash sha256
-            byte[] hash = ComputeDigest(hashAlgorithm, hash2);
+            byte[] hash = ComputeDigest(hashAlgorithm, sha256Hash);
 
-            string hashToSign = Convert.ToBase64String(hash);
             string hashOid = GetHashOid(HashAlgorithm.SHA1);
             byte[] digestInfo = CreateDigestInfo(hash, hashOid);
 
@@ -204,18 +203,14 @@ namespace CAdESSigner
                     return null;
                 }
             }
-            string erccKey = Convert.ToBase64String(signBytes);
             #endregion
             string sbase64 = Convert.ToBase64String(signBytes);
             sbase64 = "<START-SIGNATURE>"+sbase64+"</START-SIGNATURE>\n";
-            string serialNum = Convert.ToBase64String(bCert);
-            serialNum = "<START-CERTIFICATE>" + serialNum + "</START-CERTIFICATE>\n";
+            string certificateBlock = Convert.ToBase64String(bCert);
+            certificateBlock = "<START-CERTIFICATE>" + certificateBlock + "</START-CERTIFICATE>\n";
             string versionSignature = "<SIGNER-VERSION>V-NCODE_01.05.2013</SIGNER-VERSION>";
             // combie all
-            var output = (string)null;
-            var count = data.Length;
-            output = data.Substring(0, count) + '\n' + sbase64+serialNum +versionSignature;
-            return output;
+            return data + '\n' + sbase64+certificateBlock +versionSignature;
         }
         public bool CheckHashSignature(byte[] signBytes, X509Certificate2 cert, byte[] hash)
         {

@@ -81,7 +81,7 @@ namespace xmlSigning
                     return;
                 }
                 xmlData = xmlData.Trim();
-                if (IsInputFilefilesigned(xmlData))
+                if (IsInputFileSigned(xmlData))
                 {
                     Console.WriteLine("91: Input file is already signed");
                     return;
@@ -112,7 +112,7 @@ namespace xmlSigning
                 Console.WriteLine("80: " + ex.ToString());
             }
         }
-        public static bool IsInputFilefilesigned(string data) {
+        public static bool IsInputFileSigned(string data) {
             return data.Contains("startSignature") || data.Contains("startCertificate");
         }
 
