@@ -12,7 +12,7 @@ Public Class frmKeyPass
             Exit Sub
         End If
 
-        If Connection.State = 0 Then
+        If Connection.State = ConnectionState.Closed Then
             Connection.Open()
         End If
         Dim cmd As New SqlCommand("Update Config set Config=@Config where co_Code=@co_Code and br_Code=@br_Code and ConfigName='Digital_Key_Password'", Connection)

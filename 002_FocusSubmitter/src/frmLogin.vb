@@ -8,7 +8,7 @@ Public Class frmLogin
             Exit Sub
         End If
 
-        If Connection.State = 0 Then
+        If Connection.State = ConnectionState.Closed Then
             Connection.Open()
         End If
         Dim cmd As New SqlCommand("Select EmployeeID, EmployeeName from Employee_Master where UserName=@UserName and Password=@Password", Connection)

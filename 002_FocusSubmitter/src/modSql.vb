@@ -5,7 +5,7 @@ Imports ADODB
 
 Module modSql
     ''' <summary>
-    ''' Every helper shares this one connection. Each opens it when closed (State 0) and none closes
+    ''' Every helper shares this one connection. Each opens it when closed and none closes
     ''' it, so it stays open between calls.
     ''' </summary>
     Public Connection As SqlConnection
@@ -30,7 +30,7 @@ Module modSql
     Public Function getsqldata(ByVal squry As String) As DataSet
         Dim da As SqlDataAdapter
         Dim ds As New DataSet
-        If Connection.State = 0 Then
+        If Connection.State = ConnectionState.Closed Then
             Connection.Open()
         End If
         da = New SqlDataAdapter(squry, Connection)
@@ -40,7 +40,7 @@ Module modSql
     Public Function getsqldatatable(ByVal squry As String) As DataTable
         Dim da As SqlDataAdapter
         Dim d2 As New DataTable
-        If Connection.State = 0 Then
+        If Connection.State = ConnectionState.Closed Then
             Connection.Open()
         End If
         da = New SqlDataAdapter(squry, Connection)
@@ -54,7 +54,7 @@ Module modSql
     Public Function getdatatable(ByVal squry As String) As ADODB.Recordset
         Dim da As SqlDataAdapter
         Dim d2 As New DataTable
-        If Connection.State = 0 Then
+        If Connection.State = ConnectionState.Closed Then
             Connection.Open()
         End If
         da = New SqlDataAdapter(squry, Connection)
@@ -68,7 +68,7 @@ Module modSql
         Dim cmd As SqlClient.SqlCommand
         Dim Retval As Integer
         cmd = New SqlClient.SqlCommand(squery, Connection)
-        If Connection.State = 0 Then
+        If Connection.State = ConnectionState.Closed Then
             Connection.Open()
         End If
         Retval = cmd.ExecuteNonQuery
@@ -77,7 +77,7 @@ Module modSql
     Public Function ReturnFieldName(ByVal squry As String) As String
         Dim dtst As New DataSet
         Dim ReturnVal As String
-        If Connection.State = 0 Then
+        If Connection.State = ConnectionState.Closed Then
             Connection.Open()
         End If
         Dim da As New SqlDataAdapter(squry, Connection)
