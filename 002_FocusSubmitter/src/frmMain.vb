@@ -18,8 +18,8 @@ Public Class frmMain
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim PcKeyS As String = ReadIni("SETTINGS", "URL", "")
-        If PcKeyS = "" Then
+        Dim strURL As String = ReadIni("SETTINGS", "URL", "")
+        If strURL = "" Then
             frmPassCode.ShowDialog()
         Else
             Dim VersionInfo As String = My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build & "." & My.Application.Info.Version.Revision
@@ -249,8 +249,6 @@ Public Class frmMain
         End If
 
         If cmbModule.Text = "Export" Or cmbModule.Text = "Exp Amendment" Or cmbModule.Text = "Exp GR" Then
-            Dim storedt As New DataTable
-
             dt = getsqldatatable("Select a.Job_No, b.DocNo, b.ImpExpCode, b.BranchNo, b.CHA_ExpName, a.POF from flat_files a LEFT JOIN i_document_header b on b.Co_Code=a.co_Code and b.Br_Code=a.br_Code and b.yCode=a.yCode and b.EDI_Job_No=a.Job_No where a.co_Code='" & mCoCode & "' and a.br_Code='" & mBrCode & "' and a.yCode='" & mYear & "' and a.Module='" & cmbModule.Text & "' and a.isSubmitted<>'Y' order by a.ID desc")
         Else
             dt = getsqldatatable("Select a.Job_No, b.BEDocNo, b.BEIECode, b.BEBrSrNo, b.BEImp_Name, a.POF from flat_files a LEFT JOIN b_header b on b.Co_Code=a.co_Code and b.Br_Code=a.br_Code and b.yCode=a.yCode and b.EDI_Job_No=a.Job_No where a.co_Code='" & mCoCode & "' and a.br_Code='" & mBrCode & "' and a.yCode='" & mYear & "' and a.Module='" & cmbModule.Text & "' and a.isSubmitted<>'Y' order by a.ID desc")
@@ -324,24 +322,24 @@ Public Class frmMain
 
     Private Sub jobGrid_CellClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         If e.RowIndex >= 0 AndAlso e.ColumnIndex = 0 Then
-            Dim checked As Boolean = True
-            Dim checked1 As Boolean = False
+            Dim allChecked As Boolean = True
+            Dim anyChecked As Boolean = False
             For Each row As DataGridViewRow In jobGrid.Rows
                 If Not Convert.ToBoolean(row.Cells("checkBoxColumn").EditedFormattedValue) Then
-                    checked = False
+                    allChecked = False
                 Else
-                    checked1 = True
+                    anyChecked = True
                 End If
             Next
 
-            If checked1 Then
+            If anyChecked Then
                 btnSign.Enabled = True
                 btnMark.Enabled = True
             Else
                 btnSign.Enabled = False
                 btnMark.Enabled = False
             End If
-            headerCheckBox.Checked = checked
+            headerCheckBox.Checked = allChecked
         End If
     End Sub
 
@@ -374,7 +372,6 @@ Public Class frmMain
             Dim coCode As String = mCoCode
             Dim brCode As Integer = mBrCode
             Dim yCode As String = cmbYear.Text
-            Dim JobNos As String = jobList
             If doSign(coCode, brCode, yCode, jobList) Then
                 LoadJobs()
             End If
@@ -444,7 +441,6 @@ Public Class frmMain
                         End If
                         writeIni("SETTINGS", "Default Folder", tmpPath)
                     Else
-                        Dim strFolder = ""
                         If Strings.Right(Trim(sFolder), 1) = "\" Then
                             tmpPath = sFolder
                         Else
@@ -558,7 +554,7 @@ Public Class frmMain
                                     lblProgress.Text = "Submitting job " & jobNo
                                     isSubmitted = False
                                     If filesubmit(signedFile, jobNo, dtFileNames(2, mCounter), cmbModule.Text) Then
-                                        Dim o = changedata("Update flat_files SET isSubmitted='Y',SubmittedBy=" & EmployeeID & " where co_Code='" & CoCode & "' and br_Code=" & brCode & " and yCode='" & mYear & "' and Job_No=" & jobNo & " and Module='" & cmbModule.Text & "'")
+                                        changedata("Update flat_files SET isSubmitted='Y',SubmittedBy=" & EmployeeID & " where co_Code='" & CoCode & "' and br_Code=" & brCode & " and yCode='" & mYear & "' and Job_No=" & jobNo & " and Module='" & cmbModule.Text & "'")
                                         If isLogCreated Then
                                             WriteLog("Update flat_files SET isSubmitted='Y',SubmittedBy=" & EmployeeID & " where co_Code='" & CoCode & "' and br_Code=" & brCode & " and yCode='" & mYear & "' and Job_No=" & jobNo & " and Module='" & cmbModule.Text & "'", "")
                                         End If
@@ -706,7 +702,7 @@ Public Class frmMain
 
         If jobList <> "" Then
             jobList = Strings.Left(jobList, Len(jobList) - 1)
-            Dim o = changedata("Update flat_files SET isSubmitted='Y', SubmittedBY='" & EmployeeID & "' where co_Code='" & mCoCode & "' and br_Code=" & mBrCode & " and yCode='" & mYear & "' and Job_No IN (" & jobList & ") and Module='" & cmbModule.Text & "'")
+            changedata("Update flat_files SET isSubmitted='Y', SubmittedBY='" & EmployeeID & "' where co_Code='" & mCoCode & "' and br_Code=" & mBrCode & " and yCode='" & mYear & "' and Job_No IN (" & jobList & ") and Module='" & cmbModule.Text & "'")
 
         End If
 

@@ -42,25 +42,25 @@ Public Class frmPassCode
             End If
 
             Dim ipAddresses As IPAddress() = Dns.GetHostAddresses(txtURL.Text)
-            Dim tMac As String
+            Dim strIP As String
 
             For Each ip As IPAddress In ipAddresses
-                tMac = ip.ToString()
+                strIP = ip.ToString()
                 Exit For
             Next
 
-            If tMac <> "" Then
-                Dim xWeb As New WebClient()
-                Dim maxResult As String = xWeb.DownloadString("https://erp.vendor.example/getDBDetails.aspx?i=" & Uri.EscapeDataString(tMac))
+            If strIP <> "" Then
+                Dim client As New WebClient()
+                Dim dbDetails As String = client.DownloadString("https://erp.vendor.example/getDBDetails.aspx?i=" & Uri.EscapeDataString(strIP))
 
-                If InStr(maxResult, "^") > 0 Then
-                    Dim xLoc As String()
-                    xLoc = Split(maxResult, "^")
+                If InStr(dbDetails, "^") > 0 Then
+                    Dim arrDetails As String()
+                    arrDetails = Split(dbDetails, "^")
 
-                    If xLoc.Count > 0 Then
-                        txtDBName.Text = xLoc(0)
-                        txtDBPass.Text = xLoc(1)
-                        txtDBPort.Text = xLoc(2)
+                    If arrDetails.Count > 0 Then
+                        txtDBName.Text = arrDetails(0)
+                        txtDBPass.Text = arrDetails(1)
+                        txtDBPort.Text = arrDetails(2)
                     End If
                 End If
             End If
@@ -94,9 +94,9 @@ Public Class frmPassCode
     End Sub
 
     Private Sub frmPassCode_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        Dim xX As String = ReadIni("SETTINGS", "URL", "")
+        Dim strURL As String = ReadIni("SETTINGS", "URL", "")
 
-        If xX = "" Then
+        If strURL = "" Then
             Environment.[Exit](7)
         End If
     End Sub

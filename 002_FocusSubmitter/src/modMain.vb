@@ -20,12 +20,10 @@ Module modMain
 
     Public Function Encrypt(plainText As String, _
                          ByVal passPhrase As String) As String
-        Dim saltValueB As String = "packmyboxwithfivedozenliquorjugs"
-        Dim saltValue As String = saltValueB
+        Dim saltValue As String = "packmyboxwithfivedozenliquorjugs"
         Dim hashAlgorithm As String = "SHA1"
         Dim passwordIterations As Integer = 2
-        Dim initVectorB As String = "@1B2c3D4e5F6g7H8"
-        Dim initVector As String = initVectorB
+        Dim initVector As String = "@1B2c3D4e5F6g7H8"
         Dim keySize As Integer = 256
 
         Dim initVectorBytes = Encoding.ASCII.GetBytes(initVector)
@@ -49,13 +47,11 @@ Module modMain
 
     Public Function Decrypt(cipherText As String, _
                          ByVal passPhrase As String) As String
-        On Error GoTo l0
-        Dim saltValueB As String = "packmyboxwithfivedozenliquorjugs"
-        Dim saltValue As String = saltValueB
+        On Error GoTo ErrorHandler
+        Dim saltValue As String = "packmyboxwithfivedozenliquorjugs"
         Dim hashAlgorithm As String = "SHA1"
         Dim passwordIterations As Integer = 2
-        Dim initVectorB As String = "@1B2c3D4e5F6g7H8"
-        Dim initVector As String = initVectorB
+        Dim initVector As String = "@1B2c3D4e5F6g7H8"
         Dim keySize As Integer = 256
 
         Dim initVectorBytes As Byte()
@@ -83,7 +79,7 @@ Module modMain
         Dim plainText As String
         plainText = Encoding.UTF8.GetString(plainTextBytes, 0, decryptedByteCount)
         Return plainText
-l0:
+ErrorHandler:
         MsgBox(Err.Description, MsgBoxStyle.Information, DrName)
         End
     End Function
@@ -102,8 +98,6 @@ l0:
 
     Public Function WriteLog(ByVal strLog As String, Optional ByVal fName As String = "") As Boolean
         Try
-            Dim fcHead As String = ""
-
             '' Create the log file if it does not exist
             Dim strFileName As String
 
@@ -124,13 +118,13 @@ l0:
         End Try
     End Function
     Public Function writeFile(ByVal text As String, ByVal fileName As String)
-        On Error GoTo lstep
+        On Error GoTo ErrorHandler
         If IO.File.Exists(fileName) Then
             IO.File.Delete(fileName)
         End If
         IO.File.WriteAllText(fileName, text)
         Return True
-lstep:
+ErrorHandler:
         WriteLog(Err.Description)
         Return False
     End Function
